@@ -1,0 +1,42 @@
+using System;
+using System.Windows.Forms;
+using ADODB;
+namespace GetClipBoard
+{
+    public class CJACCESS3
+    {
+        /// <summary>
+        /// Null until Open_Connection runs; each call replaces it.
+        /// </summary>
+        public static Connection adoMyNumClip;
+
+        //************************************************
+        //接続処理
+        //************************************************
+        public static void Open_Connection()
+        {
+            String TimeoutStr;
+
+            TimeoutStr = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(16);  //タイムアウト値セット
+            adoMyNumClip = new Connection();
+            adoMyNumClip.Mode = ConnectModeEnum.adModeReadWrite;
+            adoMyNumClip.Open(CGetClipBoard.JPath.MyNum_Connect, "", "", Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(TimeoutStr));
+            // Busy-waits without sleeping until the state is open; there is no other exit, so the
+            // calling thread blocks until then.
+            do
+            {
+            }
+            while (!(adoMyNumClip.State == (int)ObjectStateEnum.adStateOpen));
+        }
+
+        //************************************************
+        //切断
+
+        //************************************************
+        public static void Close_Connection()
+        {
+            // Open_Connection must run first.
+            adoMyNumClip.Close();
+        }
+    }
+}
