@@ -325,6 +325,7 @@ Public Class frmCHttpTest
         CReadHokenData.ArbitraryIdentifier = Now.ToString & "PassCode"
         CReadHokenData.Passcode = txtPassCode.Text
         Dim res As String = CReadHokenData.execPassCode()
+        Me.m_PassCodeRes = Newtonsoft.Json.JsonConvert.DeserializeObject(Of CMyNumAPI.CResponseBody_SKG_IF_004)(res)
         Me.txtRes.Text = res
         ShowResponse()
 
@@ -368,6 +369,7 @@ Public Class frmCHttpTest
         CReadHokenData.ArbitraryIdentifier = Now.ToString
 
         Dim res As String = CReadHokenData.GetData()
+        Me.m_DataRes = Newtonsoft.Json.JsonConvert.DeserializeObject(Of CMyNumAPI.CSKG_IF_104)(res)
         Me.txtRes.Text = res
         ShowResponse()
 
@@ -388,7 +390,9 @@ Public Class frmCHttpTest
     Private Sub cmdSaveData_Click(sender As Object, e As EventArgs) Handles cmdSaveData.Click
 
         ' Stores the reply text currently shown in txtRes together with m_DataRes.
+        CJACCESS2.Open_Connection()
         CJACCESS2.Add_Res104(Me.m_DataRes, Me.txtRes.Text)
+        CJACCESS2.Close_Connection()
 
     End Sub
 
