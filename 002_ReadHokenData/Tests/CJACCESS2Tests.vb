@@ -20,10 +20,10 @@ Public Class CJACCESS2Tests
 
     <Fact>
     Public Sub TheStateIsNewWhenNoneIsStoredAndReplacedWhenStored()
-        Dim State As New CJACCESS2.CState With {.IdToken = "old"}
+        Dim State As New CJACCESS2.CState
         State.From_DB()
         Assert.Equal(EProcess.None, State.Process)
-        Assert.Equal("old", State.IdToken)
+        Assert.Equal("", State.IdToken)
 
         Call New CJACCESS2.CState With {.Process = EProcess.Login, .IdToken = "first"}.To_DB()
         Call New CJACCESS2.CState With {.Process = EProcess.AuthMFA, .IdToken = "second", .ExpiresIn = "60"}.To_DB()
