@@ -85,8 +85,8 @@ namespace ADODB
         }
 
         /// <summary>
-        /// Runs CommandText with the parameters in the order of its ? marks. The rows it returns, if
-        /// any, are read into the Recordset at once.
+        /// Runs CommandText with the parameters in the order of its ? marks. The first row it returns,
+        /// if any, is read into the Recordset at once.
         /// </summary>
         public Recordset Execute([Optional] out object RecordsAffected, [Optional] ref object Parameters, int Options = -1)
         {
@@ -121,7 +121,7 @@ namespace ADODB
 
         public Field this[object Index]
         {
-            get { return new Field { Value = Owner.Rows[0][Owner.Names.IndexOf((string)Index)] }; }
+            get { return new Field { Value = Owner.Row[Owner.Names.IndexOf((string)Index)] }; }
         }
     }
 
@@ -131,23 +131,22 @@ namespace ADODB
     public class Recordset
     {
         internal readonly List<string> Names = new List<string>();
-        internal readonly List<object[]> Rows = new List<object[]>();
+        internal object[] Row;
 
         internal Recordset(SqliteDataReader reader)
         {
             for (int i = 0; i < reader.FieldCount; i++)
                 Names.Add(reader.GetName(i));
-            while (reader.Read())
+            if (reader.Read())
             {
-                object[] row = new object[reader.FieldCount];
-                reader.GetValues(row);
-                Rows.Add(row);
+                Row = new object[reader.FieldCount];
+                reader.GetValues(Row);
             }
         }
 
         public bool EOF
         {
-            get { return Rows.Count == 0; }
+            get { return Row == null; }
         }
 
         public Fields Fields
@@ -157,7 +156,7 @@ namespace ADODB
 
         public void Close()
         {
-            Rows.Clear();
+            Row = null;
         }
     }
 }
