@@ -11,4 +11,6 @@ stub=$!
 trap 'kill $stub' EXIT
 while [ ! -s "$pem" ]; do sleep 0.2; done
 cert-sync --user "$pem" > /dev/null
-MONO_IOMAP=all xvfb-run -a dotnet test ReadHokenData.slnx --no-build
+# -noreset: Mono's WinForms connects, disconnects and connects again; a server reset in between
+# refuses the second connection.
+MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" dotnet test ReadHokenData.slnx --no-build
