@@ -20,9 +20,10 @@ namespace GetClipBoard
             TimeoutStr = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(16);  //タイムアウト値セット
             adoMyNumClip = new Connection();
             adoMyNumClip.Mode = ConnectModeEnum.adModeReadWrite;
-            adoMyNumClip.Open(CGetClipBoard.JPath.MyNum_Connect, "", "", Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(TimeoutStr));
-            // Busy-waits without sleeping until the state is open; there is no other exit, so the
-            // calling thread blocks until then.
+            adoMyNumClip.ConnectionTimeout = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(TimeoutStr);
+            adoMyNumClip.Open(CGetClipBoard.JPath.MyNum_Connect, "", "");
+            // Open is synchronous and throws when the connection cannot be made, so the state is
+            // open here and the loop ends at once.
             do
             {
             }

@@ -60,6 +60,20 @@ Public Class CJACCESS2Tests
         Assert.Equal("5", CJACCESS2.CResponse.From_DB().HistoryDataCount)
     End Sub
 
+    ''' <summary>
+    ''' A database that cannot be opened ends the call with the error; it does not wait forever.
+    ''' </summary>
+    <Fact>
+    Public Sub OpenFailsOnAMissingDatabase()
+        CReadHokenData.Path_KDATA = IO.Path.GetTempPath() + "missing/"
+        Dim Open = Task.Run(AddressOf CJACCESS2.Open_Connection)
+        Dim Ended = Task.WaitAny({Open}, 10000) = 0
+        CReadHokenData.Path_KDATA = Folder
+        CJACCESS2.Open_Connection()
+        Assert.True(Ended, "Open_Connection did not return")
+        Assert.IsType(Of IO.FileNotFoundException)(Open.Exception.InnerException)
+    End Sub
+
     <Fact>
     Public Sub SearchRepliesAreKeyedFrom1AndDeletedTogether()
         For Each Count In {"3", "4"}

@@ -13,8 +13,9 @@ Public Class CJACCESS2
     Public Shared Sub Open_Connection()
         adoMyNum = New ADODB.Connection
         adoMyNum.Mode = ADODB.ConnectModeEnum.adModeReadWrite
-        adoMyNum.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + CReadHokenData.Path_KDATA + "MyNum.mdb", "", "", 16)
-        ' Options 16 opens asynchronously, so wait until the state is open.
+        adoMyNum.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + CReadHokenData.Path_KDATA + "MyNum.mdb", "", "")
+        ' Open is synchronous and throws when the database cannot be opened, so the state is open
+        ' here and the loop ends at once.
         Do
         Loop While adoMyNum.State <> ADODB.ObjectStateEnum.adStateOpen
     End Sub

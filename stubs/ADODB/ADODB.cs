@@ -5,13 +5,14 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Runtime.InteropServices;
+using System.Threading.Tasks;
 using Mono.Data.Sqlite;
 
 namespace ADODB
 {
     public enum ConnectModeEnum { adModeReadWrite = 3 }
 
-    public enum ObjectStateEnum { adStateClosed = 0, adStateOpen = 1 }
+    public enum ObjectStateEnum { adStateClosed = 0, adStateOpen = 1, adStateConnecting = 2 }
 
     public enum DataTypeEnum { adEmpty = 0, adInteger = 3, adVarWChar = 202 }
 
@@ -19,21 +20,43 @@ namespace ADODB
 
     public class Connection
     {
-        internal SqliteConnection Database;
+        // ADO's adAsyncConnect option.
+        private const int AsyncConnect = 16;
+
+        internal volatile SqliteConnection Database;
+        private volatile bool Connecting;
 
         public ConnectModeEnum Mode { get; set; }
 
+        /// <summary>
+        /// Seconds to wait for the connection; opening a file does not wait, so it is only kept.
+        /// </summary>
+        public int ConnectionTimeout { get; set; } = 15;
+
         public int State
         {
-            get { return (int)(Database == null ? ObjectStateEnum.adStateClosed : ObjectStateEnum.adStateOpen); }
+            get { return (int)(Connecting ? ObjectStateEnum.adStateConnecting : Database == null ? ObjectStateEnum.adStateClosed : ObjectStateEnum.adStateOpen); }
         }
 
         /// <summary>
         /// Opens the file named by Data Source; a backslash there is a path separator. A file that
-        /// does not exist is not created. The open is synchronous, whatever Options asks.
+        /// does not exist is not created, and the open throws. With Options adAsyncConnect (16) it
+        /// returns at once and opens in the background, as ADO does: a failure then throws nowhere
+        /// and leaves the state closed.
         /// </summary>
         public void Open(string ConnectionString = "", string UserID = "", string Password = "", int Options = -1)
         {
+            if (Options == AsyncConnect)
+            {
+                Connecting = true;
+                Task.Run(() =>
+                {
+                    try { Open(ConnectionString, UserID, Password); }
+                    catch (Exception) { }
+                    Connecting = false;
+                });
+                return;
+            }
             string file = "";
             foreach (string part in ConnectionString.Split(';'))
             {
