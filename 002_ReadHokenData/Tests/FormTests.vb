@@ -26,6 +26,26 @@ Public Class FormTests
         Assert.Equal("3", Res104(2).MessageBody.InquiryResultInfo.HistoryDataCount)
     End Sub
 
+    ''' <summary>
+    ''' HTTPS Request shows the page; when no host answers, the text shown before stays.
+    ''' </summary>
+    <Fact>
+    Public Sub HttpsRequestShowsThePageAndKeepsItWhenNoHostAnswers()
+        ' HttpClient takes its proxy from http_proxy, as the screen's start sets it.
+        Using Form As New frmCHttpTest
+            Form.Show()
+            Environment.SetEnvironmentVariable("http_proxy", Proxy)
+            Click(Form, "cmdRead")
+            Dim Page = Form.Controls("txtRes").Text
+            Assert.Contains("Vendor page", Page)
+
+            Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:9")
+            Click(Form, "cmdRead")
+            Environment.SetEnvironmentVariable("http_proxy", Nothing)
+            Assert.Equal(Page, Form.Controls("txtRes").Text)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ToDBStoresTheReplyInTheFile()
         NewDatabase()

@@ -206,6 +206,7 @@ Partial Class frmCHttpTest
         '
         Me.numPageCount.Font = New System.Drawing.Font("MS UI Gothic", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
         Me.numPageCount.Location = New System.Drawing.Point(416, 54)
+        Me.numPageCount.Maximum = New Decimal(New Integer() {2147483647, 0, 0, 0})
         Me.numPageCount.Name = "numPageCount"
         Me.numPageCount.Size = New System.Drawing.Size(141, 23)
         Me.numPageCount.TabIndex = 17

@@ -15,7 +15,9 @@ Public Class frmCHttpTest
             Try
                 'コンテンツを取得
                 Dim t As Task(Of Net.Http.HttpResponseMessage) = cl.GetAsync(uri)
-                t.Wait()
+                ' GetResult throws the request's own exception, not an AggregateException, so
+                ' the Catch blocks below take it.
+                t.GetAwaiter().GetResult()
 
                 '取得したコンテンツの読み込み
                 Return t.Result.Content.ReadAsStringAsync().Result
@@ -303,6 +305,7 @@ Public Class frmCHttpTest
         ' The file must exist at this fixed path and is read as UTF-8.
         Dim objReader As New System.IO.StreamReader("C:\DDD\MyNoResTest.txt", System.Text.Encoding.GetEncoding("utf-8"))
         Dim SourceText As String = objReader.ReadToEnd()
+        objReader.Close()
 
         Dim rResponseBodyType104 As CMyNumAPI.CSKG_IF_104 = Newtonsoft.Json.JsonConvert.DeserializeObject(Of CMyNumAPI.CSKG_IF_104)(SourceText)
         CJACCESS2.Open_Connection()
@@ -343,8 +346,7 @@ Public Class frmCHttpTest
         ' and the Catch sets 0.
         Dim CountRes As CMyNumAPI.CSKG_IF_102 = Newtonsoft.Json.JsonConvert.DeserializeObject(Of CMyNumAPI.CSKG_IF_102)(res)
         Try
-            ' numPageCount keeps the default Maximum of 100. A count above that, such as 250,
-            ' throws ArgumentOutOfRangeException and ends as 0.
+            ' numPageCount's Maximum is that of PageCount's Integer, so any count fits.
             Me.numPageCount.Value = CDec(CountRes.MessageBody.InquiryResultInfo.HistoryDataCount)
         Catch ex As Exception
             Me.numPageCount.Value = 0
