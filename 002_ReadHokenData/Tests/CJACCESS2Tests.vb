@@ -69,6 +69,7 @@ Public Class CJACCESS2Tests
         Dim Open = Task.Run(AddressOf CJACCESS2.Open_Connection)
         Dim Ended = Task.WaitAny({Open}, 10000) = 0
         CReadHokenData.Path_KDATA = Folder
+        ' Opened again for Dispose to close.
         CJACCESS2.Open_Connection()
         Assert.True(Ended, "Open_Connection did not return")
         Assert.IsType(Of IO.FileNotFoundException)(Open.Exception.InnerException)
