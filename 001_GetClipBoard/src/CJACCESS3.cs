@@ -1,5 +1,4 @@
 using System;
-using System.Windows.Forms;
 using ADODB;
 namespace GetClipBoard
 {
@@ -15,12 +14,9 @@ namespace GetClipBoard
         //************************************************
         public static void Open_Connection()
         {
-            String TimeoutStr;
-
-            TimeoutStr = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(16);  //タイムアウト値セット
             adoMyNumClip = new Connection();
             adoMyNumClip.Mode = ConnectModeEnum.adModeReadWrite;
-            adoMyNumClip.ConnectionTimeout = Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(TimeoutStr);
+            adoMyNumClip.ConnectionTimeout = 16;  //タイムアウト値セット
             adoMyNumClip.Open(CGetClipBoard.JPath.MyNum_Connect, "", "");
             // Open is synchronous and throws when the connection cannot be made, so the state is
             // open here and the loop ends at once.
