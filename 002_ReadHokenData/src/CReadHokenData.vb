@@ -252,8 +252,7 @@ Public Class CReadHokenData
         Dim Json = JsonConvert.SerializeObject(Req_SKG_IF_001)
 
         Dim Client As New System.Net.WebClient
-        Dim Enc = Text.Encoding.UTF8
-        Client.Encoding = Enc
+        Client.Encoding = Text.Encoding.UTF8
         Client.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         Client.Headers.Add("Host", Get_Host)
 
@@ -275,7 +274,7 @@ Public Class CReadHokenData
                 ' other failures, such as a timeout or a name lookup error, only the exception
                 ' message is kept.
                 Dim res As New CJACCESS2.CResponse(CJACCESS2.CResponse.EErrorFLag.NotExistResponseError,
-                                                  CInt(errorResponse.StatusCode), "", "", errorResponse.StatusDescription, ArbitraryIdentifier, "")
+                                                  errorResponse.StatusCode, "", "", errorResponse.StatusDescription, ArbitraryIdentifier, "")
                 res.To_DB()
             Else
                 Dim res As New CJACCESS2.CResponse(CJACCESS2.CResponse.EErrorFLag.NotExistResponseError,
@@ -367,8 +366,7 @@ Finish:
             Dim Json = JsonConvert.SerializeObject(Req_SKG_IF_003)
 
             Dim Client As New System.Net.WebClient
-            Dim Enc = Text.Encoding.UTF8
-            Client.Encoding = Enc
+            Client.Encoding = Text.Encoding.UTF8
             Client.Headers.Add("Content-Type", "application/json; charset=UTF-8")
             Client.Headers.Add("Host", Get_Host)
 
@@ -467,8 +465,7 @@ Finish:
 
 
         Dim Client As New System.Net.WebClient
-        Dim Enc = Text.Encoding.UTF8
-        Client.Encoding = Enc
+        Client.Encoding = Text.Encoding.UTF8
         Client.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         Client.Headers.Add("Host", Get_Host)
         ' The IdToken from the MFA step is sent as the whole Authorization value, with no scheme
@@ -563,8 +560,7 @@ Finish:
 
 
         Dim Client As New System.Net.WebClient
-        Dim Enc = Text.Encoding.UTF8
-        Client.Encoding = Enc
+        Client.Encoding = Text.Encoding.UTF8
         Client.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         Client.Headers.Add("Host", Get_Host)
         Client.Headers.Add("Authorization", MyNumState.IdToken)
@@ -658,8 +654,7 @@ Finish:
         Dim Json = JsonConvert.SerializeObject(Req_SKG_IF_007)
 
         Dim Client As New System.Net.WebClient
-        Dim Enc = Text.Encoding.UTF8
-        Client.Encoding = Enc
+        Client.Encoding = Text.Encoding.UTF8
         Client.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         Client.Headers.Add("Host", Get_Host)
         Client.Headers.Add("Authorization", MyNumState.IdToken)
@@ -759,8 +754,7 @@ Finish:
         Dim Json = JsonConvert.SerializeObject(Req_SKG_IF_005)
 
         Dim Client As New System.Net.WebClient
-        Dim Enc = Text.Encoding.UTF8
-        Client.Encoding = Enc
+        Client.Encoding = Text.Encoding.UTF8
         Client.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         Client.Headers.Add("Host", Get_Host)
         Client.Headers.Add("Authorization", MyNumState.IdToken)
@@ -862,8 +856,7 @@ Finish:
         Dim Json = JsonConvert.SerializeObject(Req_SKG_IF_105)
 
         Dim Client As New System.Net.WebClient
-        Dim Enc = Text.Encoding.UTF8
-        Client.Encoding = Enc
+        Client.Encoding = Text.Encoding.UTF8
         Client.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         Client.Headers.Add("Host", Get_Host)
         Client.Headers.Add("Authorization", MyNumState.IdToken)
@@ -998,8 +991,6 @@ Finish:
         Dim name As Reflection.AssemblyName
         For Each name In MyAssembliesNameArray
             Dim MyAppAssembly As Reflection.Assembly = Reflection.Assembly.Load(name.FullName)
-            Dim myatt As System.Attribute = System.Attribute.GetCustomAttribute(MyAppAssembly, GetType(System.Reflection.AssemblyCopyrightAttribute))
-            Dim mytr As Reflection.AssemblyCopyrightAttribute = CType(myatt, Reflection.AssemblyCopyrightAttribute)
 
             If name.Name = "ADODB" Then
                 MsgBox(name.Name + " : " + MyAppAssembly.Location)

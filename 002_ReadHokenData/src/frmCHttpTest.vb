@@ -71,8 +71,7 @@ Public Class frmCHttpTest
         Dim url As String = "https://rest.skg-st.onshikaku.org/skg-api-stg/MSA50050/execLogin"
         Dim JSON As String = Newtonsoft.Json.JsonConvert.SerializeObject(ReqBody)
         Dim _WebClient As New System.Net.WebClient
-        Dim TextEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
-        _WebClient.Encoding = TextEncoding
+        _WebClient.Encoding = System.Text.Encoding.UTF8
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
@@ -100,8 +99,7 @@ Public Class frmCHttpTest
         Dim url As String = "https://rest.skg-st.onshikaku.org/skg-api-stg/MSA50050/authMFA"
         Dim JSON As String = Newtonsoft.Json.JsonConvert.SerializeObject(ReqBody)
         Dim _WebClient As New System.Net.WebClient
-        Dim TextEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
-        _WebClient.Encoding = TextEncoding
+        _WebClient.Encoding = System.Text.Encoding.UTF8
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
@@ -126,8 +124,7 @@ Public Class frmCHttpTest
         Dim url As String = "https://rest.skg-st.onshikaku.org/skg-api-stg/MSA50051/execLogout"
         Dim JSON As String = Newtonsoft.Json.JsonConvert.SerializeObject(ReqBody)
         Dim _WebClient As New System.Net.WebClient
-        Dim TextEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
-        _WebClient.Encoding = TextEncoding
+        _WebClient.Encoding = System.Text.Encoding.UTF8
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
@@ -154,8 +151,7 @@ Public Class frmCHttpTest
         Dim url As String = "https://rest.skg-st.onshikaku.org/skg-api-stg/MSA50053/count"
         Dim JSON As String = Newtonsoft.Json.JsonConvert.SerializeObject(ReqBody)
         Dim _WebClient As New System.Net.WebClient
-        Dim TextEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
-        _WebClient.Encoding = TextEncoding
+        _WebClient.Encoding = System.Text.Encoding.UTF8
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
@@ -181,8 +177,7 @@ Public Class frmCHttpTest
         Dim url As String = "https://rest.skg-st.onshikaku.org/skg-api-stg/MSA50053/search"
         Dim JSON As String = Newtonsoft.Json.JsonConvert.SerializeObject(ReqBody)
         Dim _WebClient As New System.Net.WebClient
-        Dim TextEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
-        _WebClient.Encoding = TextEncoding
+        _WebClient.Encoding = System.Text.Encoding.UTF8
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
@@ -211,8 +206,7 @@ Public Class frmCHttpTest
         Dim url As String = "https://rest.skg-st.onshikaku.org/skg-api-stg/MSA50051/refreshToken"
         Dim JSON As String = Newtonsoft.Json.JsonConvert.SerializeObject(ReqBody)
         Dim _WebClient As New System.Net.WebClient
-        Dim TextEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
-        _WebClient.Encoding = TextEncoding
+        _WebClient.Encoding = System.Text.Encoding.UTF8
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
@@ -237,8 +231,7 @@ Public Class frmCHttpTest
         Dim url As String = "https://rest.skg-st.onshikaku.org/skg-api-stg/MSA50053/regist"
         Dim JSON As String = Newtonsoft.Json.JsonConvert.SerializeObject(ReqBody)
         Dim _WebClient As New System.Net.WebClient
-        Dim TextEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
-        _WebClient.Encoding = TextEncoding
+        _WebClient.Encoding = System.Text.Encoding.UTF8
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
