@@ -43,12 +43,12 @@ Public Class CReadHokenData
     Public Shared InsuredIdentificationNumber As String = ""
     Public Shared InsuredBranchNumber As String = ""
 
-    Public Shared DvevelopMode As Boolean = False
+    Public Shared DevelopMode As Boolean = False
 
     Public Shared Sub Main()
-        ' With DvevelopMode set, exceptions are left unhandled so they stop in the debugger.
+        ' With DevelopMode set, exceptions are left unhandled so they stop in the debugger.
         ' Otherwise they end in a message box, and the response file is not written.
-        If DvevelopMode = True Then
+        If DevelopMode = True Then
             Main2()
         Else
             Try

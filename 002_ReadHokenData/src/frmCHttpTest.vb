@@ -5,7 +5,7 @@ Public Class frmCHttpTest
     ''' Blocks until the reply body is read and returns it as text. Returns Nothing when either
     ''' Catch block runs; any other exception reaches the caller.
     ''' </summary>
-    Function GetWebPageAsync(uri As System.Uri) As String
+    Function GetWebPage(uri As System.Uri) As String
         Using cl As New Net.Http.HttpClient()
             'ヘッダーの追加
             cl.DefaultRequestHeaders.Add("User-Agent", "Mozilla/5.0 (Windows NT 6.3; Trident/7.0; rv:11.0) like Gecko")
@@ -56,7 +56,7 @@ Public Class frmCHttpTest
     Private Sub cmdRead_Click(sender As Object, e As EventArgs) Handles cmdRead.Click
         Console.WriteLine("HttpClientクラスでWebページを取得する")
         Dim uri As New Uri("http://www.vendor.example/")
-        Dim res As String = GetWebPageAsync(uri)
+        Dim res As String = GetWebPage(uri)
         If res IsNot Nothing Then
             Me.txtRes.Text = res
         End If
@@ -75,11 +75,11 @@ Public Class frmCHttpTest
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
-        Dim HTTPReq As String = ""
+        Dim ResString As String = ""
         Try
             ' UploadString sends a POST. WebClient throws on a non-success HTTP status, so such
             ' replies end in the Catch and return "" rather than the reply body.
-            HTTPReq = _WebClient.UploadString(url, JSON)
+            ResString = _WebClient.UploadString(url, JSON)
         Catch ex As Exception
             OutPutError("例外発生!")
             Dim i As Exception = ex
@@ -92,7 +92,7 @@ Public Class frmCHttpTest
 
         ' Runs after the Try on both the success and the caught-failure paths.
         _WebClient.Dispose()
-        Return HTTPReq
+        Return ResString
     End Function
     Function PassCode(ReqBody As CMyNumAPI.CRequestBody_SKG_IF_003) As String
 
@@ -103,9 +103,9 @@ Public Class frmCHttpTest
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
-        Dim HTTPReq As String = ""
+        Dim ResString As String = ""
         Try
-            HTTPReq = _WebClient.UploadString(url, JSON)
+            ResString = _WebClient.UploadString(url, JSON)
         Catch ex As Exception
             OutPutError("例外発生!")
             Dim i As Exception = ex
@@ -117,7 +117,7 @@ Public Class frmCHttpTest
         End Try
 
         _WebClient.Dispose()
-        Return HTTPReq
+        Return ResString
     End Function
     Function LogOut(ReqBody As CMyNumAPI.CRequestBody_SKG_IF_007) As String
 
@@ -130,9 +130,9 @@ Public Class frmCHttpTest
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
         ' The IdToken is sent as the whole header value, with no scheme prefix.
         _WebClient.Headers.Add("Authorization", Me.m_PassCodeRes.MessageBody.IdToken)
-        Dim HTTPReq As String = ""
+        Dim ResString As String = ""
         Try
-            HTTPReq = _WebClient.UploadString(url, JSON)
+            ResString = _WebClient.UploadString(url, JSON)
         Catch ex As Exception
             OutPutError("例外発生!")
             Dim i As Exception = ex
@@ -144,7 +144,7 @@ Public Class frmCHttpTest
         End Try
 
         _WebClient.Dispose()
-        Return HTTPReq
+        Return ResString
     End Function
     Function GetCount(ReqBody As CMyNumAPI.CRequestBody_SKG_IF_101) As String
 
@@ -156,9 +156,9 @@ Public Class frmCHttpTest
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
         _WebClient.Headers.Add("Authorization", Me.m_PassCodeRes.MessageBody.IdToken)
-        Dim HTTPReq As String = ""
+        Dim ResString As String = ""
         Try
-            HTTPReq = _WebClient.UploadString(url, JSON)
+            ResString = _WebClient.UploadString(url, JSON)
         Catch ex As Exception
             OutPutError("例外発生!")
             Dim i As Exception = ex
@@ -170,7 +170,7 @@ Public Class frmCHttpTest
         End Try
 
         _WebClient.Dispose()
-        Return HTTPReq
+        Return ResString
     End Function
     Function GetData(ReqBody As CMyNumAPI.CRequestBody_SKG_IF_103) As String
 
@@ -182,9 +182,9 @@ Public Class frmCHttpTest
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
         _WebClient.Headers.Add("Authorization", Me.m_PassCodeRes.MessageBody.IdToken)
-        Dim HTTPReq As String = ""
+        Dim ResString As String = ""
         Try
-            HTTPReq = _WebClient.UploadString(url, JSON)
+            ResString = _WebClient.UploadString(url, JSON)
         Catch ex As Exception
             OutPutError("例外発生!")
             Dim i As Exception = ex
@@ -196,7 +196,7 @@ Public Class frmCHttpTest
         End Try
 
         _WebClient.Dispose()
-        Return HTTPReq
+        Return ResString
     End Function
     ''' <summary>
     ''' Like Login, this sends no Authorization header.
@@ -210,9 +210,9 @@ Public Class frmCHttpTest
 
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
-        Dim HTTPReq As String = ""
+        Dim ResString As String = ""
         Try
-            HTTPReq = _WebClient.UploadString(url, JSON)
+            ResString = _WebClient.UploadString(url, JSON)
         Catch ex As Exception
             OutPutError("例外発生!")
             Dim i As Exception = ex
@@ -224,7 +224,7 @@ Public Class frmCHttpTest
         End Try
 
         _WebClient.Dispose()
-        Return HTTPReq
+        Return ResString
     End Function
     Function Regist(ReqBody As CMyNumAPI.CRequestBody_SKG_IF_105) As String
 
@@ -236,9 +236,9 @@ Public Class frmCHttpTest
         _WebClient.Headers.Add("Content-Type", "application/json; charset=UTF-8")
         _WebClient.Headers.Add("Host", "rest.skg-st.onshikaku.org")
         _WebClient.Headers.Add("Authorization", Me.m_PassCodeRes.MessageBody.IdToken)
-        Dim HTTPReq As String = ""
+        Dim ResString As String = ""
         Try
-            HTTPReq = _WebClient.UploadString(url, JSON)
+            ResString = _WebClient.UploadString(url, JSON)
         Catch ex As Exception
             OutPutError("例外発生!")
             Dim i As Exception = ex
@@ -250,7 +250,7 @@ Public Class frmCHttpTest
         End Try
 
         _WebClient.Dispose()
-        Return HTTPReq
+        Return ResString
     End Function
 
     ''' <summary>
